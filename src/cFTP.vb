@@ -229,7 +229,7 @@ Public Class cFTP
             mMemStream = Me.GetInfo(DirPtr)
             strList = System.Text.Encoding.ASCII.GetString(mMemStream.ToArray(), 0, CInt(mMemStream.Length))
             cResponse = Me.GetResponse
-            If cResponse.Substring(0, 4) <> "150 " Then
+            If cResponse.Substring(0, 4) <> "226 " Then
                 RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
             End If
         Catch ex As Exception
