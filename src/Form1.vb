@@ -553,7 +553,7 @@ Partial Public Class Form1
                 UpLoadToDB(oFTP, Path, strFile)
             Next
             ParseTextFile(BackupFolder + objIni.ReadString("BACKUP", "Parse1", "userbouquets.file.epl", Filename))
-            oFTP_Transferring(i, UBound(Bouguets))
+            oFTP_Transferring(0, UBound(Bouguets))
             For i = 1 To UBound(Bouguets)
                 oFTP_Transferring(i, UBound(Bouguets))
                 UpLoadToDB(oFTP, Path, Bouguets(i))
