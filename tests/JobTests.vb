@@ -68,7 +68,7 @@ Public Class JobTests
         Try
             Using f As PPSave.Form1 = Box.Open()
                 f.MenuItem5.PerformClick()
-            f.ComboBox1.SelectedIndex = 0
+                f.ComboBox1.SelectedIndex = 0
                 Assert.Equal({"Error", "Error"}, Stands.Answer(DialogResult.OK, AddressOf f.Button1.PerformClick))
             End Using
             Assert.False(File.Exists(Sent))
