@@ -218,20 +218,20 @@ Partial Public Class Form1
 
 #Region " Functions"
     Private Function DownloadFile(ByVal uri As String, ByVal destFile As String, Optional ByVal username As String = Nothing, Optional ByVal pwd As String = Nothing) As Boolean
+        Dim wc As New WebClient
         Try
-            Dim wc As New WebClient
             If Not (username Is Nothing) AndAlso Not (pwd Is Nothing) Then
                 wc.Credentials = New System.Net.NetworkCredential(username, pwd)
             End If
             wc.DownloadFile(uri, destFile)
-            wc.Dispose()
-            wc = Nothing
             Return True
         Catch e As Exception
             MsgBox(LangArray(8), Microsoft.VisualBasic.MsgBoxStyle.Information, "Error")
 
             Return False
         Finally
+            wc.Dispose()
+            wc = Nothing
         End Try
     End Function
 
@@ -241,6 +241,7 @@ Partial Public Class Form1
 
             If Not IsNothing(File) Then
                 File.IdVerify(username, pwd)
+                If Not File.Connected Then Throw New IOException("No FTP connection to " & ip)
                 File.FtpPutFile(sourceFile, destFile, GetFileSize(sourceFile))
             End If
             If Not IsNothing(File) Then
@@ -434,7 +435,7 @@ Partial Public Class Form1
         Dim objReader As StreamReader
         Dim ii As Integer
         Dim Parser As String
-        ReDim Bouguets(50)
+        ReDim Bouguets(0)
         Try
             ParseFile = Replace(ParseFile, "\\", "\")
             objReader = File.OpenText(ParseFile)
@@ -454,6 +455,7 @@ Partial Public Class Form1
             Parser = objReader.ReadLine()
             If InStr(Parser, "/") > 0 Then
                 ii = ii + 1
+                ReDim Preserve Bouguets(ii)
                 Bouguets(ii) = Parser.Substring(InStrRev(Parser, "/", -1, CompareMethod.Binary))
             End If
         Loop
@@ -476,6 +478,7 @@ Partial Public Class Form1
         Dim lngFSize As Long
         If Not IsNothing(oFTP) Then
             oFTP.IdVerify(logon.Text, passord.Text)
+            If Not oFTP.Connected Then Throw New IOException("No FTP connection to " & ip.Text)
             lngFSize = GetFileSize((BackupFolder + File))
             oFTP.FtpPutFile(BackupFolder + File, Path + File, lngFSize)
         End If

@@ -129,14 +129,14 @@ Public Class cFTP
             mBytes = System.Text.Encoding.ASCII.GetBytes("QUIT" & vbCrLf)
             mNetStream.Write(mBytes, 0, mBytes.Length)
             Call GetResponse()
-            'Release resources
-            mTCPClient.Close()
         Catch ex As Exception
             RaiseEvent ErrorOccured(EC.ConnectionClosingFailed, ex.ToString)
             Exit Sub
         Finally
-            ' This runs in Finally, so the object counts as disconnected even when QUIT or the
-            ' socket close fails.
+            ' This runs in Finally, so the socket is closed and the object counts as disconnected
+            ' even when QUIT fails.
+            'Release resources
+            mTCPClient.Close()
             mConnected = False
         End Try
     End Sub
@@ -192,6 +192,7 @@ Public Class cFTP
         Response = Me.GetResponse
         If Response.Substring(0, 4) <> "230 " Then
             RaiseEvent ErrorOccured(EC.ServerRejectedPass, "Incorrect password! Server rejected password...")
+            Call Close()
             Exit Sub
         Else
             ' After a 230 reply the server may still send more welcome lines. They are drained so
@@ -226,6 +227,10 @@ Public Class cFTP
             ' This reads the preliminary reply that comes before the listing arrives on the data
             ' channel.
             cResponse = Me.GetResponse
+            If Left(cResponse, 1) <> "1" Then
+                RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
+                Exit Function
+            End If
             mMemStream = Me.GetInfo(DirPtr)
             strList = System.Text.Encoding.ASCII.GetString(mMemStream.ToArray(), 0, CInt(mMemStream.Length))
             cResponse = Me.GetResponse
@@ -281,8 +286,8 @@ Public Class cFTP
         Return Item
     End Function
     ''' <summary>
-    ''' BytesWillRec = 0 reads until no more data is waiting after the first blocking read. A
-    ''' positive value reads until that many bytes have come. A negative value raises
+    ''' BytesWillRec = 0 reads until the server closes the data connection. A positive value
+    ''' reads until that many bytes have come or the connection closes. A negative value raises
     ''' InvalidFileLength and returns Nothing.
     ''' </summary>
     Private Function OtherPortGet(ByVal intDataPort As Integer, Optional ByVal BytesWillRec As Long = 0) As IO.MemoryStream
@@ -301,7 +306,7 @@ Public Class cFTP
             ' DownloadFailed.
             RaiseEvent Transferring(CInt(CountBytesRec), CInt(BytesWillRec))
             If BytesWillRec = 0 Then
-                Do While mDataStream.DataAvailable
+                Do While mTCPData.Client.Poll(-1, Net.Sockets.SelectMode.SelectRead) And mTCPData.Available > 0
                     mBytes = New [Byte](mTCPData.ReceiveBufferSize) {}
                     intBytesRec = mDataStream.Read(mBytes, 0, CInt(mTCPData.ReceiveBufferSize))
                     mMemStream.Write(mBytes, 0, CInt(intBytesRec))
@@ -311,7 +316,7 @@ Public Class cFTP
                     System.Windows.Forms.Application.DoEvents()
                 Loop
             Else
-                Do While CountBytesRec < BytesWillRec
+                Do While CountBytesRec < BytesWillRec And intBytesRec > 0
                     mBytes = New [Byte](mTCPData.ReceiveBufferSize) {}
                     intBytesRec = mDataStream.Read(mBytes, 0, CInt(mTCPData.ReceiveBufferSize))
                     mMemStream.Write(mBytes, 0, CInt(intBytesRec))
@@ -420,7 +425,10 @@ Public Class cFTP
             DataPort = cmdPasv2Port()
             ' RETR must follow cmdPasv2Port, because the data connection is already open when the
             ' server starts sending.
-            FtpCommand("RETR " & strFile)
+            If Left(FtpCommand("RETR " & strFile), 1) <> "1" Then
+                RaiseEvent ErrorOccured(EC.FTPGetFileFailed, "Server refused RETR " & strFile & "!")
+                Exit Function
+            End If
             mMemStream = OtherPortGet(DataPort, intSize)
             Bytes = mMemStream.ToArray
             ' File.Create overwrites an existing file at strDest.
@@ -455,6 +463,10 @@ Public Class cFTP
             ' has been answered.
             DataPort = cmdPasv2Port()
             Res = FtpCommand("STOR " & strDest)
+            If Left(Res, 1) <> "1" Then
+                RaiseEvent ErrorOccured(EC.FTPPutFileFailed, "Server refused STOR " & strDest & "!")
+                Exit Function
+            End If
             'Parse the string to get the IP address on the Server
             'that stores the Server's Passive data port
             index0 = CShort(mFTPResponse.LastIndexOf(")", mFTPResponse.Length - 1))
@@ -487,11 +499,15 @@ Public Class cFTP
             RaiseEvent ServerCalled(cResponse)
             mBytes = System.Text.Encoding.ASCII.GetBytes(cResponse)
             mNetStream.Write(mBytes, 0, mBytes.Length)
+            If Left(Me.GetResponse, 1) <> "1" Then
+                RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
+                Exit Function
+            End If
             'Get the list in a long string for output:
             mMemStream = Me.GetInfo(DirPtr)
             FileDet = System.Text.Encoding.ASCII.GetString(mMemStream.ToArray(), 0, CInt(mMemStream.Length))
             cResponse = Me.GetResponse
-            If cResponse.Substring(0, 4) <> "150 " Then
+            If cResponse.Substring(0, 4) <> "226 " Then
                 RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
                 Exit Function
             End If
@@ -517,7 +533,7 @@ Public Class cFTP
             mMemStream.Write(mBytes, 0, CInt(intBytesRec))
             CountBytesRec = intBytesRec
             If BytesWillRec = 0 Then
-                Do While mDataStream.DataAvailable
+                Do While mTCPData.Client.Poll(-1, Net.Sockets.SelectMode.SelectRead) And mTCPData.Available > 0
                     mBytes = New [Byte](mTCPData.ReceiveBufferSize) {}
                     intBytesRec = mDataStream.Read(mBytes, 0, CInt(mTCPData.ReceiveBufferSize))
                     mMemStream.Write(mBytes, 0, CInt(intBytesRec))
@@ -526,7 +542,7 @@ Public Class cFTP
                     System.Windows.Forms.Application.DoEvents()
                 Loop
             Else
-                Do While CountBytesRec < BytesWillRec
+                Do While CountBytesRec < BytesWillRec And intBytesRec > 0
                     mBytes = New [Byte](mTCPData.ReceiveBufferSize) {}
                     intBytesRec = mDataStream.Read(mBytes, 0, CInt(mTCPData.ReceiveBufferSize))
                     mMemStream.Write(mBytes, 0, CInt(intBytesRec))
@@ -543,20 +559,20 @@ Public Class cFTP
     Public Function FolderOp(ByVal cName As String, Optional ByVal bCreate As Boolean = True) As Boolean
         If bCreate Then
             ' "257 " is the success reply to MKD, and "250 " the success reply to RMD.
-            FolderOp = (FtpCommand("MKD " & cName).Substring(0, 4) = "257 ")
+            FolderOp = (Left(FtpCommand("MKD " & cName), 4) = "257 ")
         Else
-            FolderOp = (FtpCommand("RMD " & cName).Substring(0, 4) = "250 ")
+            FolderOp = (Left(FtpCommand("RMD " & cName), 4) = "250 ")
         End If
     End Function
     Public Function RenameFile(ByVal cOldName As String, ByVal cNewName As String) As Boolean
-        RenameFile = (FtpCommand("RNFR " & cOldName).Substring(0, 4) = "350 ")
+        RenameFile = (Left(FtpCommand("RNFR " & cOldName), 4) = "350 ")
         ' "And" does not short-circuit, so RNTO is sent even when RNFR did not get "350 ". The
         ' result is True only if both replies matched.
-        RenameFile = RenameFile And (FtpCommand("RNTO " & cNewName).Substring(0, 4) = "250 ")
+        RenameFile = RenameFile And (Left(FtpCommand("RNTO " & cNewName), 4) = "250 ")
         Return RenameFile
     End Function
     Public Function DeleteFile(ByVal cFileName As String) As Boolean
         ' Success is taken to mean only a "250 " reply to DELE.
-        DeleteFile = (FtpCommand("DELE " & cFileName).Substring(0, 4) = "250 ")
+        DeleteFile = (Left(FtpCommand("DELE " & cFileName), 4) = "250 ")
     End Function
 End Class

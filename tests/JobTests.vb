@@ -9,6 +9,18 @@ Public Class JobTests
         Me.Box = Box
     End Sub
 
+    Private Sub CopyBoxToBackup()
+        Directory.CreateDirectory(Backup)
+        For Each Name As String In Directory.GetFiles(Box.BoxFile(Enigma))
+            File.Copy(Name, Path.Combine(Backup, Path.GetFileName(Name)), True)
+        Next
+    End Sub
+
+    ' Fails, rather than hangs, when Act has not ended after 20 s.
+    Private Shared Sub Within(ByVal Act As Action)
+        Assert.True(Threading.Tasks.Task.Run(Act).Wait(20000), "Still waiting after 20 s")
+    End Sub
+
     <Fact>
     Public Sub StartFetchesTheUpdateAndFillsCaptionsAndLists()
         File.WriteAllText(Path.Combine(Stands.ExePath, "PPSave.ini"), "[UPDATE]" & vbLf & "Path=http://127.0.0.1:8000/" & vbLf)
@@ -79,13 +91,16 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub ImageGoesToRootCramfsAndAnEmptyChoiceSendsNothing()
+    Public Sub ImageGoesToRootCramfsAndAnEmptyChoiceOrAWrongPasswordSendsNothing()
         Dim Image As String = Path.Combine(Box.Work, "image.cramfs")
         File.WriteAllBytes(Image, Enumerable.Range(0, 70000).Select(Function(i) CByte(i Mod 251)).ToArray())
         Using f As PPSave.Form1 = Box.Open()
             f.MenuItem3.PerformClick()
             Assert.Equal({"Choose the image to send"}, Stands.Answer(DialogResult.Cancel, AddressOf f.Button2.PerformClick))
+            f.passord.Text = "wrong"
+            Assert.Equal({"Choose the image to send", "Error"}, Stands.Answer(DialogResult.OK, AddressOf f.Button2.PerformClick, Sub() f.OpenFileDialog1.FileName = Image))
             Assert.False(File.Exists(Box.BoxFile("tmp/root.cramfs")))
+            f.passord.Text = "dreambox"
             Dim Captions As List(Of String) = Stands.Answer(DialogResult.OK, AddressOf f.Button2.PerformClick, Sub() f.OpenFileDialog1.FileName = Image)
             Assert.Equal({"Choose the image to send", "Information"}, Captions)
         End Using
@@ -121,10 +136,7 @@ Public Class JobTests
 
     <Fact>
     Public Sub RestoreSendsTheBackupAndRebootsOnYes()
-        Directory.CreateDirectory(Backup)
-        For Each Name As String In Directory.GetFiles(Box.BoxFile(Enigma))
-            File.Copy(Name, Path.Combine(Backup, Path.GetFileName(Name)), True)
-        Next
+        CopyBoxToBackup()
         File.WriteAllText(Path.Combine(Backup, "userbouquet.2.tv"), "#NAME Changed" & vbLf)
         Using f As PPSave.Form1 = Box.Open()
             Assert.Equal({"Information"}, Stands.Answer(DialogResult.Yes, AddressOf f.Button4.PerformClick))
@@ -134,13 +146,33 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub RestoreWithNoBackupShowsTheErrorAndDoesNotReboot()
+    Public Sub RestoreWithNoBackupOrAWrongPasswordShowsTheErrorAndDoesNotReboot()
         If Directory.Exists(Backup) Then Directory.Delete(Backup, True)
         Dim Commands As Integer = Box.TelnetLog().Length
         Using f As PPSave.Form1 = Box.Open()
             Assert.Equal({"Error"}, Stands.Answer(DialogResult.Yes, AddressOf f.Button4.PerformClick))
+            CopyBoxToBackup()
+            f.passord.Text = "wrong"
+            Assert.Equal({"Error"}, Stands.Answer(DialogResult.Yes, AddressOf f.Button4.PerformClick))
         End Using
         Assert.Equal(Commands, Box.TelnetLog().Length)
+    End Sub
+
+    <Fact>
+    Public Sub RestoreGoesPastAMissingBouquetListAndTakesLongOnes()
+        CopyBoxToBackup()
+        File.WriteAllText(Path.Combine(Backup, "long.epl"), String.Concat(Enumerable.Repeat("#SERVICE: 4097:7:0:0:0:0:0:0:0:0:/" & Enigma & "userbouquet.2.tv" & vbLf, 51)))
+        File.WriteAllText(Path.Combine(Backup, "userbouquet.2.tv"), "#NAME Changed" & vbLf)
+        Dim Ini As String = Path.Combine(Box.Web, "PPSave.ini")
+        File.WriteAllText(Ini, File.ReadAllText(Ini).Replace("Parse2=userbouquets.radio.epl", "Parse2=none.epl").Replace("Parse3=userbouquets.tv.epl", "Parse3=long.epl"))
+        Try
+            Using f As PPSave.Form1 = Box.Open()
+                Assert.Equal({"Error", "Information"}, Stands.Answer(DialogResult.No, AddressOf f.Button4.PerformClick))
+            End Using
+            Assert.Equal("#NAME Changed" & vbLf, File.ReadAllText(Box.BoxFile(Enigma & "userbouquet.2.tv")))
+        Finally
+            File.Copy(Path.Combine(Box.Stubs, "web", "PPSave.ini"), Ini, True)
+        End Try
     End Sub
 
     <Fact>
@@ -182,5 +214,31 @@ Public Class JobTests
         Assert.False(File.Exists(Box.BoxFile("tmp/renamed.txt")))
         Ftp.Close()
         Assert.Empty(Errors)
+    End Sub
+
+    <Fact>
+    Public Sub FtpClientMovesWholeFilesAndStopsAtMissingPaths()
+        Dim Errors As New List(Of String)
+        Dim Ftp As New PPSave.cFTP("127.0.0.1", 21)
+        AddHandler Ftp.ErrorOccured, Sub(Code, Message) Errors.Add(Message)
+        Ftp.IdVerify("root", "dreambox")
+        Dim Data As Byte() = Enumerable.Range(0, 100000).Select(Function(i) CByte(i Mod 251)).ToArray()
+        File.WriteAllBytes(Box.BoxFile("tmp/data.bin"), Data)
+        Dim Copy As String = Path.Combine(Box.Work, "data.bin")
+        ' Size 0 reads until the server closes the data connection, as does a size that is too big.
+        For Each Size As Long In {0, Data.Length + 10}
+            Within(Sub() Ftp.FtpGetFile("/tmp/data.bin", Copy, Size))
+            Assert.Equal(Data, File.ReadAllBytes(Copy))
+        Next
+        Assert.Contains(" data.bin", Ftp.FileDet("/tmp/data.bin"))
+        Assert.StartsWith("200 ", Ftp.FtpCommand("NOOP"))
+        Assert.Empty(Errors)
+        Within(Sub() Assert.Null(Ftp.FtpGetFile("/tmp/missing", Path.Combine(Box.Work, "missing"), 0)))
+        Within(Sub() Assert.Null(Ftp.FileDet("/tmp/missing")))
+        Within(Sub() Assert.Null(Ftp.DirList("/tmp/missing")))
+        Within(Sub() Assert.Null(Ftp.FtpPutFile(Copy, "/missing/data.bin", Data.Length)))
+        Assert.False(File.Exists(Path.Combine(Box.Work, "missing")))
+        Assert.Equal(4, Errors.Count)
+        Ftp.Close()
     End Sub
 End Class
