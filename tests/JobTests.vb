@@ -16,6 +16,14 @@ Public Class JobTests
         Next
     End Sub
 
+    ' A cFTP logged in to the box stand-in, whose errors go to Errors.
+    Private Shared Function LogIn(ByVal Errors As List(Of String)) As PPSave.cFTP
+        Dim Ftp As New PPSave.cFTP("127.0.0.1", 21)
+        AddHandler Ftp.ErrorOccured, Sub(Code, Message) Errors.Add(Message)
+        Ftp.IdVerify("root", "dreambox")
+        Return Ftp
+    End Function
+
     ' Fails, rather than hangs, when Act has not ended after 20 s.
     Private Shared Sub Within(ByVal Act As Action)
         Assert.True(Threading.Tasks.Task.Run(Act).Wait(20000), "Still waiting after 20 s")
@@ -200,9 +208,7 @@ Public Class JobTests
     <Fact>
     Public Sub FtpClientListsMakesRenamesAndRemoves()
         Dim Errors As New List(Of String)
-        Dim Ftp As New PPSave.cFTP("127.0.0.1", 21)
-        AddHandler Ftp.ErrorOccured, Sub(Code, Message) Errors.Add(Message)
-        Ftp.IdVerify("root", "dreambox")
+        Dim Ftp As PPSave.cFTP = LogIn(Errors)
         Assert.True(Ftp.FolderOp("/tmp/new"))
         Assert.True(Directory.Exists(Box.BoxFile("tmp/new")))
         Assert.True(Ftp.FolderOp("/tmp/new", False))
@@ -219,9 +225,7 @@ Public Class JobTests
     <Fact>
     Public Sub FtpClientMovesWholeFilesAndStopsAtMissingPaths()
         Dim Errors As New List(Of String)
-        Dim Ftp As New PPSave.cFTP("127.0.0.1", 21)
-        AddHandler Ftp.ErrorOccured, Sub(Code, Message) Errors.Add(Message)
-        Ftp.IdVerify("root", "dreambox")
+        Dim Ftp As PPSave.cFTP = LogIn(Errors)
         Dim Data As Byte() = Enumerable.Range(0, 100000).Select(Function(i) CByte(i Mod 251)).ToArray()
         File.WriteAllBytes(Box.BoxFile("tmp/data.bin"), Data)
         Dim Copy As String = Path.Combine(Box.Work, "data.bin")
