@@ -99,7 +99,7 @@ Partial Public Class Form1
             LangArray(17) = MyIni.ReadString("TRANSLATION" + Trim(Str(Lang)), "DB_115", "", Filename)   'Run Program on Dreambox
             LangArray(18) = MyIni.ReadString("TRANSLATION" + Trim(Str(Lang)), "DB_116", "", Filename)   'About
             LangArray(19) = MyIni.ReadString("TRANSLATION" + Trim(Str(Lang)), "DB_120", "", Filename)   'Enable EPL File
-            LangArray(MaxScriptLine) = MyIni.ReadString("TRANSLATION" + Trim(Str(Lang)), "DB_121", "", Filename)   'Script Name
+            LangArray(20) = MyIni.ReadString("TRANSLATION" + Trim(Str(Lang)), "DB_121", "", Filename)   'Script Name
             LangArray(21) = MyIni.ReadString("TRANSLATION" + Trim(Str(Lang)), "DB_122", "", Filename)   'Execute script
             LangArray(22) = MyIni.ReadString("TRANSLATION" + Trim(Str(Lang)), "DB_911", "", Filename)  'Error when uploading cramfs
             LangArray(23) = MyIni.ReadString("TRANSLATION" + Trim(Str(Lang)), "DB_123", "", Filename)  'INFORMATION FOR NEW UPDATE
@@ -116,7 +116,7 @@ Partial Public Class Form1
             Label2.Text = LangArray(2)
             Label4.Text = LangArray(10)
             Label5.Text = LangArray(17)
-            Label6.Text = LangArray(MaxScriptLine)
+            Label6.Text = LangArray(20)
             Label7.Text = LangArray(26)
             Button1.Text = LangArray(3)
             Button2.Text = LangArray(4)
