@@ -43,7 +43,7 @@ Partial Public Class Form1
 
     Dim LangArray(50) As String
     Dim Langs As Int32 = 0
-    Dim Bouguets(50) As String
+    Dim Bouquets(50) As String
     Dim lngMS As Long 'Milliseconds
     Dim lngS As Long 'Seconds
     Dim lngBytesTransferred As Long
@@ -435,7 +435,7 @@ Partial Public Class Form1
         Dim objReader As StreamReader
         Dim ii As Integer
         Dim Parser As String
-        ReDim Bouguets(0)
+        ReDim Bouquets(0)
         Try
             ParseFile = Replace(ParseFile, "\\", "\")
             objReader = File.OpenText(ParseFile)
@@ -455,13 +455,13 @@ Partial Public Class Form1
             Parser = objReader.ReadLine()
             If InStr(Parser, "/") > 0 Then
                 ii = ii + 1
-                ReDim Preserve Bouguets(ii)
-                Bouguets(ii) = Parser.Substring(InStrRev(Parser, "/", -1, CompareMethod.Binary))
+                ReDim Preserve Bouquets(ii)
+                Bouquets(ii) = Parser.Substring(InStrRev(Parser, "/", -1, CompareMethod.Binary))
             End If
         Loop
         objReader.Close()
         objReader = Nothing
-        ReDim Preserve Bouguets(ii)
+        ReDim Preserve Bouquets(ii)
     End Function
 
     Private Sub DownloadFromDB(ByVal oFTP As cFTP, ByVal Path As String, ByVal File As String)
@@ -508,22 +508,22 @@ Partial Public Class Form1
                 DownloadFromDB(oFTP, Path, strFile)
             Next
             ParseTextFile(BackupFolder + objIni.ReadString("BACKUP", "Parse1", "userbouquets.file.epl", Filename))
-            oFTP_Transferring(0, UBound(Bouguets))
-            For i = 1 To UBound(Bouguets)
-                oFTP_Transferring(i, UBound(Bouguets))
-                DownloadFromDB(oFTP, Path, Bouguets(i))
+            oFTP_Transferring(0, UBound(Bouquets))
+            For i = 1 To UBound(Bouquets)
+                oFTP_Transferring(i, UBound(Bouquets))
+                DownloadFromDB(oFTP, Path, Bouquets(i))
             Next
             ParseTextFile(BackupFolder + objIni.ReadString("BACKUP", "Parse2", "userbouquets.radio.epl", Filename))
-            oFTP_Transferring(0, UBound(Bouguets))
-            For i = 1 To UBound(Bouguets)
-                oFTP_Transferring(i, UBound(Bouguets))
-                DownloadFromDB(oFTP, Path, Bouguets(i))
+            oFTP_Transferring(0, UBound(Bouquets))
+            For i = 1 To UBound(Bouquets)
+                oFTP_Transferring(i, UBound(Bouquets))
+                DownloadFromDB(oFTP, Path, Bouquets(i))
             Next
             ParseTextFile(BackupFolder + objIni.ReadString("BACKUP", "Parse3", "userbouquets.tv.epl", Filename))
-            oFTP_Transferring(0, UBound(Bouguets))
-            For i = 1 To UBound(Bouguets)
-                oFTP_Transferring(i, UBound(Bouguets))
-                DownloadFromDB(oFTP, Path, Bouguets(i))
+            oFTP_Transferring(0, UBound(Bouquets))
+            For i = 1 To UBound(Bouquets)
+                oFTP_Transferring(i, UBound(Bouquets))
+                DownloadFromDB(oFTP, Path, Bouquets(i))
             Next
         Catch ex As Exception
             MsgBox(LangArray(8), 0 + 64, "Error")
@@ -556,22 +556,22 @@ Partial Public Class Form1
                 UpLoadToDB(oFTP, Path, strFile)
             Next
             ParseTextFile(BackupFolder + objIni.ReadString("BACKUP", "Parse1", "userbouquets.file.epl", Filename))
-            oFTP_Transferring(0, UBound(Bouguets))
-            For i = 1 To UBound(Bouguets)
-                oFTP_Transferring(i, UBound(Bouguets))
-                UpLoadToDB(oFTP, Path, Bouguets(i))
+            oFTP_Transferring(0, UBound(Bouquets))
+            For i = 1 To UBound(Bouquets)
+                oFTP_Transferring(i, UBound(Bouquets))
+                UpLoadToDB(oFTP, Path, Bouquets(i))
             Next
             ParseTextFile(BackupFolder + objIni.ReadString("BACKUP", "Parse2", "userbouquets.radio.epl", Filename))
-            oFTP_Transferring(0, UBound(Bouguets))
-            For i = 1 To UBound(Bouguets)
-                oFTP_Transferring(i, UBound(Bouguets))
-                UpLoadToDB(oFTP, Path, Bouguets(i))
+            oFTP_Transferring(0, UBound(Bouquets))
+            For i = 1 To UBound(Bouquets)
+                oFTP_Transferring(i, UBound(Bouquets))
+                UpLoadToDB(oFTP, Path, Bouquets(i))
             Next
             ParseTextFile(BackupFolder + objIni.ReadString("BACKUP", "Parse3", "userbouquets.tv.epl", Filename))
-            oFTP_Transferring(0, UBound(Bouguets))
-            For i = 1 To UBound(Bouguets)
-                oFTP_Transferring(i, UBound(Bouguets))
-                UpLoadToDB(oFTP, Path, Bouguets(i))
+            oFTP_Transferring(0, UBound(Bouquets))
+            For i = 1 To UBound(Bouquets)
+                oFTP_Transferring(i, UBound(Bouquets))
+                UpLoadToDB(oFTP, Path, Bouquets(i))
             Next
 
             If MsgBox(LangArray(9), vbYesNo, "Information") = MsgBoxResult.Yes Then
