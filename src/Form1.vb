@@ -158,7 +158,7 @@ Partial Public Class Form1
                 ComboBox2.Items.Add(ScriptArray(i, 0))
             Next
         Catch ex As Exception
-            MsgBox(LangArray(7) + Chr(13) + Chr(10) + "Filename: " + Filename)
+            MsgBox(LangArray(7) + vbCrLf + "Filename: " + Filename)
         End Try
         If ComboBox1.Items.Count > 0 Then ComboBox1.SelectedIndex = 0
         If ComboBox2.Items.Count > 0 Then ComboBox2.SelectedIndex = 0
@@ -203,7 +203,7 @@ Partial Public Class Form1
         If (Trim(OpenFileDialog1.FileName) <> "") Then
             DisableALL()
             If UploadFile(ip.Text, OpenFileDialog1.FileName, "/tmp/root.cramfs", logon.Text, passord.Text) Then
-                MsgBox(LangArray(15), 0, "Information")
+                MsgBox(LangArray(15), MsgBoxStyle.OkOnly, "Information")
             End If
             StatusBarPanel2.Text = LangArray(6)
             EnableALL()
@@ -398,7 +398,7 @@ Partial Public Class Form1
         GroupBox5.Visible = False
     End Sub
     Private Sub ComboBox3_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox3.SelectedIndexChanged
-        If Trim(LangArray(23)) <> "" Then MsgBox(LangArray(23), 0, "Information")
+        If Trim(LangArray(23)) <> "" Then MsgBox(LangArray(23), MsgBoxStyle.OkOnly, "Information")
     End Sub
 
     Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
@@ -442,12 +442,12 @@ Partial Public Class Form1
         Catch e As FileNotFoundException
             If Not objReader Is Nothing Then objReader.Close()
             objReader = Nothing
-            MsgBox(LangArray(29), 0 + 64, "Error")
+            MsgBox(LangArray(29), MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, "Error")
             Return False
         Catch e As DirectoryNotFoundException
             If Not objReader Is Nothing Then objReader.Close()
             objReader = Nothing
-            MsgBox(LangArray(29), 0 + 64, "Error")
+            MsgBox(LangArray(29), MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, "Error")
             Return False
         End Try
         ii = 0
@@ -526,7 +526,7 @@ Partial Public Class Form1
                 DownloadFromDB(oFTP, Path, Bouquets(i))
             Next
         Catch ex As Exception
-            MsgBox(LangArray(8), 0 + 64, "Error")
+            MsgBox(LangArray(8), MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, "Error")
         Finally
             If Not IsNothing(oFTP) Then
                 oFTP.Close()
@@ -579,7 +579,7 @@ Partial Public Class Form1
             End If
 
         Catch ex As Exception
-            MsgBox(LangArray(8), 0 + 64, "Error")
+            MsgBox(LangArray(8), MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, "Error")
         Finally
             If Not IsNothing(oFTP) Then
                 oFTP.Close()
@@ -593,7 +593,7 @@ Partial Public Class Form1
 
     Private Sub MenuItem9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem9.Click
         If DownloadUpdate() Then
-            MsgBox(LangArray(23), 0, "Information")
+            MsgBox(LangArray(23), MsgBoxStyle.OkOnly, "Information")
             End
         End If
     End Sub
