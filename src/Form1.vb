@@ -175,7 +175,7 @@ Partial Public Class Form1
         DisableALL()            ' Disable all buttons
         Try
             If DownloadFile(TaskArray(ComboBox1.SelectedIndex + 1, 1), ExePath + TaskArray(ComboBox1.SelectedIndex + 1, 3)) Then
-                UploadFile(ip.Text, ExePath + TaskArray(ComboBox1.SelectedIndex + 1, 3), TaskArray(ComboBox1.SelectedIndex + 1, 2) + TaskArray(ComboBox1.SelectedIndex + 1, 3), (logon.Text), (passord.Text))
+                UploadFile(ip.Text, ExePath + TaskArray(ComboBox1.SelectedIndex + 1, 3), TaskArray(ComboBox1.SelectedIndex + 1, 2) + TaskArray(ComboBox1.SelectedIndex + 1, 3), logon.Text, passord.Text)
 
                 If TaskArray(ComboBox1.SelectedIndex + 1, 5) = "" Then
                     'Nothing
@@ -212,7 +212,7 @@ Partial Public Class Form1
 
     Private Sub Button7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button7.Click
         DisableALL()
-        DoScript(ip.Text, ComboBox2.SelectedIndex + 1, (logon.Text), (passord.Text))
+        DoScript(ip.Text, ComboBox2.SelectedIndex + 1, logon.Text, passord.Text)
         EnableALL()
     End Sub
 
@@ -479,7 +479,7 @@ Partial Public Class Form1
         If Not IsNothing(oFTP) Then
             oFTP.IdVerify(logon.Text, passord.Text)
             If Not oFTP.Connected Then Throw New IOException("No FTP connection to " & ip.Text)
-            lngFSize = GetFileSize((BackupFolder + File))
+            lngFSize = GetFileSize(BackupFolder + File)
             oFTP.FtpPutFile(BackupFolder + File, Path + File, lngFSize)
         End If
     End Sub
@@ -534,7 +534,7 @@ Partial Public Class Form1
             End If
             objIni = Nothing
         End Try
-        EnableAll()
+        EnableALL()
     End Sub
 
     Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button4.Click
@@ -587,7 +587,7 @@ Partial Public Class Form1
             End If
             objIni = Nothing
         End Try
-        EnableAll()
+        EnableALL()
         If RebootIsSelected Then RebootDB()
     End Sub
 
