@@ -289,13 +289,12 @@ Partial Public Class Form1
     Public Sub RebootDB()
         Dim File As New cFTP(ip.Text, 23)
         If Not IsNothing(File) Then
-            Dim FTPstr As String
             File.FtpCommand(logon.Text)
             System.Threading.Thread.Sleep(500)
-            FTPstr = File.GetResponse()
+            File.GetResponse()
             File.FtpCommand(passord.Text)
             System.Threading.Thread.Sleep(500)
-            FTPstr = File.GetResponse()
+            File.GetResponse()
             File.FtpCommand("reboot")
             System.Threading.Thread.Sleep(1000)
         End If
@@ -312,10 +311,10 @@ Partial Public Class Form1
                 Dim FTPstr As String
                 File.FtpCommand(username)
                 System.Threading.Thread.Sleep(500)
-                FTPstr = File.GetResponse()
+                File.GetResponse()
                 File.FtpCommand(pwd)
                 System.Threading.Thread.Sleep(500)
-                FTPstr = File.GetResponse()
+                File.GetResponse()
                 oFTP_Transferring(0, MaxScriptLine)
                 For j As Integer = 1 To MaxScriptLine
                     FTPstr = File.FTPResponse
