@@ -484,7 +484,7 @@ Partial Public Class Form1
     End Sub
     Private Sub MakeFolder(ByVal folder As String)
         Try
-            MkDir(BackupFolder)
+            MkDir(folder)
         Catch
         End Try
 
