@@ -147,7 +147,7 @@ Public Class cFTP
         Do
             ' New Byte(n) makes n + 1 elements, but only ReceiveBufferSize bytes are read into it.
             mBytes = New [Byte](mTCPClient.ReceiveBufferSize) {}
-            intBytesRec = mNetStream.Read(mBytes, 0, CInt(mTCPClient.ReceiveBufferSize))
+            intBytesRec = mNetStream.Read(mBytes, 0, mTCPClient.ReceiveBufferSize)
             NowGot = System.Text.Encoding.ASCII.GetString(mBytes, 0, CInt(intBytesRec))
             Reply += NowGot
         Loop While mNetStream.DataAvailable
@@ -299,7 +299,7 @@ Public Class cFTP
         End If
         Try
             mBytes = New [Byte](mTCPData.ReceiveBufferSize) {}
-            intBytesRec = mDataStream.Read(mBytes, 0, CInt(mTCPData.ReceiveBufferSize))
+            intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)
             mMemStream.Write(mBytes, 0, CInt(intBytesRec))
             CountBytesRec = intBytesRec
             ' CInt throws for counts above Integer.MaxValue, and that is reported as
@@ -308,7 +308,7 @@ Public Class cFTP
             If BytesWillRec = 0 Then
                 Do While mTCPData.Client.Poll(-1, Net.Sockets.SelectMode.SelectRead) And mTCPData.Available > 0
                     mBytes = New [Byte](mTCPData.ReceiveBufferSize) {}
-                    intBytesRec = mDataStream.Read(mBytes, 0, CInt(mTCPData.ReceiveBufferSize))
+                    intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)
                     mMemStream.Write(mBytes, 0, CInt(intBytesRec))
                     CountBytesRec += intBytesRec
                     RaiseEvent Transferring(CInt(CountBytesRec), CInt(BytesWillRec))
@@ -318,7 +318,7 @@ Public Class cFTP
             Else
                 Do While CountBytesRec < BytesWillRec And intBytesRec > 0
                     mBytes = New [Byte](mTCPData.ReceiveBufferSize) {}
-                    intBytesRec = mDataStream.Read(mBytes, 0, CInt(mTCPData.ReceiveBufferSize))
+                    intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)
                     mMemStream.Write(mBytes, 0, CInt(intBytesRec))
                     CountBytesRec += intBytesRec
                     RaiseEvent Transferring(CInt(CountBytesRec), CInt(BytesWillRec))
@@ -381,7 +381,7 @@ Public Class cFTP
             Dim StreamtoSend As IO.FileStream
             StreamtoSend = IO.File.OpenRead(strFN)
             intBytesRec = StreamtoSend.Read(mBytes, 0, CInt(FileLen(strFN)))
-            mMemStream.Write(mBytes, 0, CInt(mBytes.Length - 1))
+            mMemStream.Write(mBytes, 0, mBytes.Length - 1)
             mMemStream.WriteTo(mDataStream)
             ' Closing the data stream tells the server the upload has ended, and it then sends its
             ' completion reply.
@@ -529,13 +529,13 @@ Public Class cFTP
         End If
         Try
             mBytes = New [Byte](mTCPData.ReceiveBufferSize) {}
-            intBytesRec = mDataStream.Read(mBytes, 0, CInt(mTCPData.ReceiveBufferSize))
+            intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)
             mMemStream.Write(mBytes, 0, CInt(intBytesRec))
             CountBytesRec = intBytesRec
             If BytesWillRec = 0 Then
                 Do While mTCPData.Client.Poll(-1, Net.Sockets.SelectMode.SelectRead) And mTCPData.Available > 0
                     mBytes = New [Byte](mTCPData.ReceiveBufferSize) {}
-                    intBytesRec = mDataStream.Read(mBytes, 0, CInt(mTCPData.ReceiveBufferSize))
+                    intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)
                     mMemStream.Write(mBytes, 0, CInt(intBytesRec))
                     CountBytesRec += intBytesRec
                     Beep()
@@ -544,7 +544,7 @@ Public Class cFTP
             Else
                 Do While CountBytesRec < BytesWillRec And intBytesRec > 0
                     mBytes = New [Byte](mTCPData.ReceiveBufferSize) {}
-                    intBytesRec = mDataStream.Read(mBytes, 0, CInt(mTCPData.ReceiveBufferSize))
+                    intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)
                     mMemStream.Write(mBytes, 0, CInt(intBytesRec))
                     CountBytesRec += intBytesRec
                 Loop
