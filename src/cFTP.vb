@@ -261,8 +261,7 @@ Public Class cFTP
             ' The port is parsed from all reply text gathered since FTPResponse was last read, so
             ' the PASV reply must be the last text holding a comma and a ")". The address in the
             ' reply is not used; the data channel always goes to mServerAddr.
-            Res = mFTPResponse
-            Dim cPtrStr As String = Res
+            Dim cPtrStr As String = mFTPResponse
             Dim idx As Integer, idx2 As Integer
             idx = cPtrStr.LastIndexOf(",")
             idx2 = cPtrStr.LastIndexOf(")")
