@@ -203,7 +203,7 @@ Public Class cFTP
     End Sub
     Public Function DirList(Optional ByVal cDirectory As String = "..") As String
         'Change directory if cDirectory = "..": no changing.
-        Dim DirPtr As Integer
+        Dim DataPort As Integer
         Dim mMemStream As New IO.MemoryStream
         Dim strList As String
         If Not mConnected Then Exit Function
@@ -211,7 +211,7 @@ Public Class cFTP
         Try
             ' PASV must open the data connection before LIST is sent, otherwise the server has
             ' nowhere to send the listing.
-            DirPtr = cmdPasv2Port()
+            DataPort = cmdPasv2Port()
             'Get the list in a long string for output:
             Dim cResponse As String
             ' ".." is a marker meaning the current directory, listed with "-aL". It is never sent
@@ -231,7 +231,7 @@ Public Class cFTP
                 RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
                 Exit Function
             End If
-            mMemStream = Me.GetInfo(DirPtr)
+            mMemStream = Me.GetInfo(DataPort)
             strList = System.Text.Encoding.ASCII.GetString(mMemStream.ToArray(), 0, CInt(mMemStream.Length))
             cResponse = Me.GetResponse
             If cResponse.Substring(0, 4) <> "226 " Then
@@ -247,7 +247,7 @@ Public Class cFTP
         mBytes = Nothing
         Dim cBuffer As String
         Dim Res As String
-        Dim Item As Integer
+        Dim Port As Integer
         cBuffer = "PASV" & vbCrLf
         RaiseEvent ServerCalled(cBuffer)
         mBytes = System.Text.Encoding.ASCII.GetBytes(cBuffer)
@@ -265,7 +265,7 @@ Public Class cFTP
             Dim idx As Integer, idx2 As Integer
             idx = cPtrStr.LastIndexOf(",")
             idx2 = cPtrStr.LastIndexOf(")")
-            Item = CType(cPtrStr.Substring(idx + 1, idx2 - idx - 1), Integer)
+            Port = CType(cPtrStr.Substring(idx + 1, idx2 - idx - 1), Integer)
 
             cBuffer = cPtrStr.Substring(1, idx - 1)
             idx2 = idx
@@ -273,8 +273,8 @@ Public Class cFTP
             ' Port = 256 * p1 + p2. For "227 Entering Passive Mode (10,0,0,5,19,137)" this gives
             ' 256 * 19 + 137 = 5001. cBuffer starts one character into the reply, so its indexes
             ' are one lower than in cPtrStr, hence the "- 2".
-            Item = 256 * CInt(cBuffer.Substring(idx + 1, idx2 - idx - 2)) + Item
-            mTCPData = New Net.Sockets.TcpClient(mServerAddr.ToString, Item)
+            Port = 256 * CInt(cBuffer.Substring(idx + 1, idx2 - idx - 2)) + Port
+            mTCPData = New Net.Sockets.TcpClient(mServerAddr.ToString, Port)
             mTCPData.ReceiveBufferSize = 16384
             mDataStream = mTCPData.GetStream
         Catch ex As Exception
@@ -282,7 +282,7 @@ Public Class cFTP
             ' 0. No error event is raised.
             MsgBox(ex.Message, , "BibI")
         End Try
-        Return Item
+        Return Port
     End Function
     ''' <summary>
     ''' BytesWillRec = 0 reads until the server closes the data connection. A positive value
@@ -487,12 +487,12 @@ Public Class cFTP
     End Function
     'LIST strFN
     Public Function FileDet(ByVal strFN As String) As String
-        Dim DirPtr As Integer
+        Dim DataPort As Integer
         Dim mMemStream As New IO.MemoryStream
         If Not mConnected Then Exit Function
         'Connect the data channel
         Try
-            DirPtr = cmdPasv2Port()
+            DataPort = cmdPasv2Port()
             Dim cResponse As String
             cResponse = "LIST " & NoCrLf(strFN) & vbCrLf
             RaiseEvent ServerCalled(cResponse)
@@ -503,7 +503,7 @@ Public Class cFTP
                 Exit Function
             End If
             'Get the list in a long string for output:
-            mMemStream = Me.GetInfo(DirPtr)
+            mMemStream = Me.GetInfo(DataPort)
             FileDet = System.Text.Encoding.ASCII.GetString(mMemStream.ToArray(), 0, CInt(mMemStream.Length))
             cResponse = Me.GetResponse
             If cResponse.Substring(0, 4) <> "226 " Then
