@@ -460,7 +460,6 @@ Partial Public Class Form1
         Loop
         objReader.Close()
         objReader = Nothing
-        ReDim Preserve Bouquets(ii)
     End Function
 
     Private Sub DownloadFromDB(ByVal oFTP As cFTP, ByVal Path As String, ByVal File As String)
